@@ -74,6 +74,7 @@ Public Class Form1
             Application.DoEvents()
             targetStream.Write(buffer, 0, count)
         Loop
+        response.Close()
         Return True
     End Function
 
