@@ -13,7 +13,7 @@ Public Class Form1
     Public errors As New StringBuilder
 
     Public Shared shunt As Boolean
-    Shared url As String = "https://downloads.example/release/"
+    Shared url As String = If(Environment.GetEnvironmentVariable("MELRENO_URL"), "https://downloads.example/release/")
 
     Public Function TransferFile(uri As String, targetPath As String) As Boolean
         Try
