@@ -238,8 +238,8 @@ Public Class Form1
         Dim floorRightPath As String = ""
         Dim floorRightVersion As String = GetFRVersion(floorRightPath)
 
-        Dim FLT2Path As String = Path.GetDirectoryName(floorRightPath) & "\flt2.exe"
-        Dim pluginPath As String = Path.GetDirectoryName(MeasurePath) & "\Plugins\ZenriVio.dll"
+        Dim FLT2Path As String = If(floorRightPath = "", "", Path.GetDirectoryName(floorRightPath) & "\flt2.exe")
+        Dim pluginPath As String = If(MeasurePath = "", "", Path.GetDirectoryName(MeasurePath) & "\Plugins\ZenriVio.dll")
 
         Dim FLT2Version As String = GetVersion(FLT2Path)
         Dim pluginVersion As String = GetVersion(pluginPath)
@@ -259,7 +259,7 @@ Public Class Form1
         End If
 
         If CompareVersions(requiredFRVersion, floorRightVersion) > 0 Then
-            If MeasureVersion = "" Then
+            If floorRightVersion = "" Then
                 ReportError($"You do not have FloorRight installed. Please install FloorRight {requiredFRVersion} or higher.")
             Else
                 ReportError($"The version of FloorRight you have installed is not supported. Please update to FloorRight {requiredFRVersion} or higher.")
@@ -279,13 +279,13 @@ Public Class Form1
             End If
         End If
 
-        If CompareVersions(requiredFLT2Version, FLT2Version) > 0 Then
+        If FLT2Path <> "" AndAlso CompareVersions(requiredFLT2Version, FLT2Version) > 0 Then
             If Not TransferFile("flt2.exe", FLT2Path) Then
                 ReportError("Error copying flt2.exe. " & userFixMessage)
             End If
         End If
 
-        If CompareVersions(requiredPluginVersion, pluginVersion) > 0 Then
+        If pluginPath <> "" AndAlso CompareVersions(requiredPluginVersion, pluginVersion) > 0 Then
             Dim pluginDir As String = Path.GetDirectoryName(pluginPath)
             If Not My.Computer.FileSystem.DirectoryExists(pluginDir) Then
                 My.Computer.FileSystem.CreateDirectory(pluginDir)

@@ -51,9 +51,22 @@ Public Class InstallTests
                         ClickInstall(Sub() urlField.SetValue(Nothing, "http://127.0.0.1:1/"), Sub() urlField.SetValue(Nothing, url)))
 
         Dim measure = Registry.GetValue(MeasureKey, "", "")
-        Dim olderMeasure = $"""{GetType(Form1).Assembly.Location}"" ""%1"""
+        Dim floorRight = Registry.GetValue(FloorRightKey, "", "")
+        Dim olderProgram = $"""{GetType(Form1).Assembly.Location}"" ""%1"""
         Assert.Contains("The version of Measure you have installed is not supported.",
-                        ClickInstall(Sub() Registry.SetValue(MeasureKey, "", olderMeasure), Sub() Registry.SetValue(MeasureKey, "", measure)))
+                        ClickInstall(Sub() Registry.SetValue(MeasureKey, "", olderProgram), Sub() Registry.SetValue(MeasureKey, "", measure)))
+
+        Dim measureMissing = ClickInstall(Sub()
+                                              Registry.SetValue(MeasureKey, "", "")
+                                              Registry.SetValue(FloorRightKey, "", olderProgram)
+                                          End Sub,
+                                          Sub()
+                                              Registry.SetValue(MeasureKey, "", measure)
+                                              Registry.SetValue(FloorRightKey, "", floorRight)
+                                          End Sub)
+        Assert.Contains("You do not have Measure installed.", measureMissing)
+        Assert.Contains("The version of FloorRight you have installed is not supported.", measureMissing)
+        Assert.DoesNotContain("The following error occurred", measureMissing)
 
         Assert.Contains("You do not have JobRunner installed.",
                         ClickInstall(Sub() Registry.SetValue(JobRunnerKey, "", ""), Sub() Registry.SetValue(JobRunnerKey, "", "URL:FMP Protocol")))
