@@ -18,15 +18,15 @@ Public Class Form1
     Public Function TransferFile(uri As String, targetPath As String) As Boolean
         Try
             FlagAsDeletable(targetPath)
-            Dim targetStream As New FileStream(targetPath, FileMode.Create)
+            Dim targetStream As New MemoryStream
             Dim x = TransferFileDeep(uri, targetStream)
-            targetStream.Close()
-            If Not x Then
-                File.Delete(targetPath)
+            If x Then
+                File.WriteAllBytes(targetPath, targetStream.ToArray())
             End If
             lblProgress.Text = ""
             Return x
         Catch ex As Exception
+            ReportError(ex.Message)
         End Try
 
         Return Nothing
@@ -38,6 +38,7 @@ Public Class Form1
             lblProgress.Text = ""
             Return x
         Catch ex As Exception
+            ReportError(ex.Message)
         End Try
 
         Return Nothing
@@ -58,6 +59,7 @@ Public Class Form1
         Try
             response = CType(request.GetResponse(), HttpWebResponse)
         Catch ex As Exception
+            ReportError(ex.Message)
         End Try
         If response Is Nothing Then Return False
 
@@ -66,15 +68,18 @@ Public Class Form1
         Dim buffer(10000) As Byte
         Dim bytesDone As Integer
         lblProgress.Text = "Downloading file(s)"
-        Do
-            Dim count As Integer = responseStream.Read(buffer, 0, 10000)
-            If count = 0 Then Exit Do
-            bytesDone += count
-            Progress(bytesDone / totalBytes)
-            Application.DoEvents()
-            targetStream.Write(buffer, 0, count)
-        Loop
-        response.Close()
+        Try
+            Do
+                Dim count As Integer = responseStream.Read(buffer, 0, 10000)
+                If count = 0 Then Exit Do
+                bytesDone += count
+                Progress(bytesDone / totalBytes)
+                Application.DoEvents()
+                targetStream.Write(buffer, 0, count)
+            Loop
+        Finally
+            response.Close()
+        End Try
         Return True
     End Function
 
