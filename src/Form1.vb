@@ -290,7 +290,7 @@ Public Class Form1
             End If
         End If
 
-        If pluginPath <> "" AndAlso CompareVersions(requiredPluginVersion, pluginVersion) > 0 Then
+        If pluginPath <> "" AndAlso CompareVersions(requiredPluginVersion, pluginVersion) > 0 AndAlso Not MeasureIsRunning() Then
             Dim pluginDir As String = Path.GetDirectoryName(pluginPath)
             If Not My.Computer.FileSystem.DirectoryExists(pluginDir) Then
                 My.Computer.FileSystem.CreateDirectory(pluginDir)
