@@ -12,7 +12,7 @@ Imports Microsoft.Win32
 Public Class Form1
     Public errors As New StringBuilder
 
-    Public Shared shunt As Boolean
+    Public Shared installing As Boolean
     Shared url As String = If(Environment.GetEnvironmentVariable("MELRENO_URL"), "https://downloads.example/release/")
 
     Public Function TransferFile(uri As String, targetPath As String) As Boolean
@@ -163,8 +163,8 @@ Public Class Form1
     End Sub
 
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
-        If shunt Then Exit Sub
-        shunt = True
+        If installing Then Exit Sub
+        installing = True
         Try
             Install()
         Catch ex As Exception
@@ -177,7 +177,7 @@ Public Class Form1
             TextBox1.Text = "Some errors occurred in installation. Please correct these are try again:" & vbCrLf & vbCrLf & errors.ToString()
         End If
         ProgressBar1.Value = 0
-        shunt = False
+        installing = False
     End Sub
 
     Private Sub ApplyRegistryChanges()
