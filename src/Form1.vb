@@ -19,12 +19,12 @@ Public Class Form1
         Try
             FlagAsDeletable(targetPath)
             Dim targetStream As New MemoryStream
-            Dim x = TransferFileDeep(uri, targetStream)
-            If x Then
+            Dim transferred = TransferFileDeep(uri, targetStream)
+            If transferred Then
                 File.WriteAllBytes(targetPath, targetStream.ToArray())
             End If
             lblProgress.Text = ""
-            Return x
+            Return transferred
         Catch ex As Exception
             ReportError(ex.Message)
         End Try
@@ -33,10 +33,10 @@ Public Class Form1
     End Function
     Public Function TransferFile(uri As String, targetStream As Stream) As Boolean
         Try
-            Dim x = TransferFileDeep(uri, targetStream)
+            Dim transferred = TransferFileDeep(uri, targetStream)
             targetStream.Close()
             lblProgress.Text = ""
-            Return x
+            Return transferred
         Catch ex As Exception
             ReportError(ex.Message)
         End Try
