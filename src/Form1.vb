@@ -111,10 +111,10 @@ Public Class Form1
             Return ""
         End If
         floorRightPath = parts(1)
-        Dim floorRightAssembly = FileVersionInfo.GetVersionInfo(parts(1))
-        If floorRightAssembly Is Nothing Then Return ""
+        Dim versionInfo = FileVersionInfo.GetVersionInfo(parts(1))
+        If versionInfo Is Nothing Then Return ""
 
-        Return CStr(floorRightAssembly.FileMajorPart) & "." & CStr(floorRightAssembly.FileMinorPart) & "." & CStr(floorRightAssembly.FileBuildPart) & "." & CStr(floorRightAssembly.FilePrivatePart)
+        Return CStr(versionInfo.FileMajorPart) & "." & CStr(versionInfo.FileMinorPart) & "." & CStr(versionInfo.FileBuildPart) & "." & CStr(versionInfo.FilePrivatePart)
 
     End Function
 
@@ -135,10 +135,10 @@ Public Class Form1
         If Not File.Exists(filepath) Then
             Return ""
         End If
-        Dim assemblyInfo = FileVersionInfo.GetVersionInfo(filepath)
-        If assemblyInfo Is Nothing Then Return ""
+        Dim versionInfo = FileVersionInfo.GetVersionInfo(filepath)
+        If versionInfo Is Nothing Then Return ""
 
-        Return CStr(assemblyInfo.FileMajorPart) & "." & CStr(assemblyInfo.FileMinorPart) & "." & CStr(assemblyInfo.FileBuildPart) & "." & CStr(assemblyInfo.FilePrivatePart)
+        Return CStr(versionInfo.FileMajorPart) & "." & CStr(versionInfo.FileMinorPart) & "." & CStr(versionInfo.FileBuildPart) & "." & CStr(versionInfo.FilePrivatePart)
     End Function
 
     Private Sub Button3_Click(sender As Object, e As EventArgs)
