@@ -147,10 +147,10 @@ Public Class Form1
     End Sub
 
     Public Function MeasureIsRunning() As Boolean
-        Dim mProcess() As Process
-        mProcess = System.Diagnostics.Process.GetProcesses()
-        For Each mProces As Process In mProcess
-            If mProces.ProcessName.Contains("msr6") Then
+        Dim processes() As Process
+        processes = System.Diagnostics.Process.GetProcesses()
+        For Each runningProcess As Process In processes
+            If runningProcess.ProcessName.Contains("msr6") Then
                 Return True
             End If
         Next
