@@ -114,7 +114,7 @@ Public Class Form1
         Dim versionInfo = FileVersionInfo.GetVersionInfo(parts(1))
         If versionInfo Is Nothing Then Return ""
 
-        Return CStr(versionInfo.FileMajorPart) & "." & CStr(versionInfo.FileMinorPart) & "." & CStr(versionInfo.FileBuildPart) & "." & CStr(versionInfo.FilePrivatePart)
+        Return versionInfo.FileMajorPart & "." & versionInfo.FileMinorPart & "." & versionInfo.FileBuildPart & "." & versionInfo.FilePrivatePart
 
     End Function
 
@@ -138,7 +138,7 @@ Public Class Form1
         Dim versionInfo = FileVersionInfo.GetVersionInfo(filepath)
         If versionInfo Is Nothing Then Return ""
 
-        Return CStr(versionInfo.FileMajorPart) & "." & CStr(versionInfo.FileMinorPart) & "." & CStr(versionInfo.FileBuildPart) & "." & CStr(versionInfo.FilePrivatePart)
+        Return versionInfo.FileMajorPart & "." & versionInfo.FileMinorPart & "." & versionInfo.FileBuildPart & "." & versionInfo.FilePrivatePart
     End Function
 
     Private Sub Button3_Click(sender As Object, e As EventArgs)
