@@ -221,7 +221,6 @@ Public Class Form1
     Sub Install()
         TextBox1.Text = ""
         errors.Clear()
-        Dim config As New MemoryStream
         Dim configStream As New MemoryStream
         configStream.Position = 0
         If Not Me.TransferFile("melreno.xml", configStream) Then
